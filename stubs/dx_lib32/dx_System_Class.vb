@@ -14,8 +14,13 @@ Public Class dx_System_Class
     ''' Shows the open-file dialog and returns the chosen path, or "" when it is cancelled.
     ''' </summary>
     Public Function DLG_OpenFile(ByVal hWnd As Integer, ByVal Filter As String, ByVal Title As String, ByVal InitialDir As String) As String
+        ' Windows hands the focus back to the window that had it when the dialog closes; here no
+        ' window manager may do that, so the dialog does.
+        Dim Anterior As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(Abierto) Abierto.Focused)
         Using Dialogo As New OpenFileDialog With {.Filter = Filter, .Title = Title, .InitialDirectory = InitialDir}
-            If Dialogo.ShowDialog(Control.FromHandle(New IntPtr(hWnd))) = DialogResult.OK Then Return Dialogo.FileName
+            Dim Resultado As DialogResult = Dialogo.ShowDialog(Control.FromHandle(New IntPtr(hWnd)))
+            If Anterior IsNot Nothing Then Anterior.Focus()
+            If Resultado = DialogResult.OK Then Return Dialogo.FileName
         End Using
         Return ""
     End Function
