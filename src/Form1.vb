@@ -124,6 +124,7 @@ Public Class Form1
         oPCT2.load(oGFX, oSystem, imgMenu1, 800, 600, 60, 20)
         oBtnLoadImg.load(oGFX, oSystem, imgBtnImagen, 120, 50, 60, 630)
         oBtnJuego1.load(oGFX, oSystem, imgBtnJugar, 120, 50, 190, 630)
+        oBtnJuego2.load(oGFX, oSystem, imgBtnJugar, 120, 50, 320, 630)
         oBtnSalir.load(oGFX, oSystem, imgBtnCancelar, 120, 50, 900, 710)
 
         'Agregando Botones
@@ -164,6 +165,8 @@ Public Class Form1
             oBtnLoadImg.Input(oInput.Mouse)
             oBtnJuego1.Draw()
             oBtnJuego1.Input(oInput.Mouse)
+            oBtnJuego2.Draw()
+            oBtnJuego2.Input(oInput.Mouse)
 
             ' The tiles are drawn after oPCT2 so the shuffled picture is painted over the board's
             ' background.

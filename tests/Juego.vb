@@ -23,7 +23,8 @@ Friend Class Juego
         Hilo.SetApartmentState(ApartmentState.STA)
         Hilo.Start()
         Ventana = BuscarVentana(Titulo)
-        Form = Application.OpenForms.OfType(Of Form1)().Single()
+        ' A game that a test has ended may still stand in OpenForms, closed.
+        Form = Application.OpenForms.OfType(Of Form1)().Single(Function(Abierto) Not Abierto.IsDisposed)
     End Sub
 
     ''' <summary>
@@ -54,13 +55,17 @@ Friend Class Juego
     End Sub
 
     ''' <summary>
-    ''' The picture button, then the open-file dialog: a path typed and accepted, or Escape.
+    ''' The picture button, then the open-file dialog: a path typed and accepted, or Cancel.
     ''' </summary>
     Public Sub ElegirImagen(ByVal Ruta As String)
         Xdo($"mousemove --window {Ventana} 130 665 click 1")
         Dim Dialogo As String = BuscarVentana("Abrir imagen")
-        Xdo($"mousemove --window {Dialogo} 300 100 " & If(Ruta = "", "key Escape", $"type --delay 20 {Ruta}"))
-        If Ruta <> "" Then Xdo("key Return")
+        If Ruta = "" Then
+            Xdo($"mousemove --window {BuscarVentana("Cancel")} 5 5 click 1")
+        Else
+            Xdo($"mousemove --window {Dialogo} 300 100 type --delay 20 {Ruta}")
+            Xdo("key Return")
+        End If
         Esperar()
     End Sub
 
@@ -89,10 +94,11 @@ Friend Class Juego
     End Function
 
     ''' <summary>
-    ''' Lets the window take what xdotool sent, and the loop run a few frames after it.
+    ''' Lets the window take what xdotool sent, and the loop run a few frames after it, unless the
+    ''' game ended.
     ''' </summary>
     Private Sub Esperar()
-        Thread.Sleep(500)
+        If Hilo.Join(500) Then Return
         For i As Integer = 1 To 3
             EnJuego(Function() True)
         Next
