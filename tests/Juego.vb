@@ -25,6 +25,12 @@ Friend Class Juego
         Ventana = BuscarVentana(Titulo)
         ' A game that a test has ended may still stand in OpenForms, closed.
         Form = Application.OpenForms.OfType(Of Form1)().Single(Function(Abierto) Not Abierto.IsDisposed)
+        ' The window shows before Form1_Load has set the screens up; CuadroSelectOld is the last
+        ' field it sets before its loop.
+        For i As Integer = 1 To 100
+            If Campo("CuadroSelectOld") = -1 Then Return
+            Thread.Sleep(100)
+        Next
     End Sub
 
     ''' <summary>
@@ -60,11 +66,13 @@ Friend Class Juego
     Public Sub ElegirImagen(ByVal Ruta As String)
         Xdo($"mousemove --window {Ventana} 130 665 click 1")
         Dim Dialogo As String = BuscarVentana("Abrir imagen")
+        ' Sent to the dialog's own windows: with no window manager here, the game window may
+        ' stay above the dialog.
         If Ruta = "" Then
-            Xdo($"mousemove --window {BuscarVentana("Cancel")} 5 5 click 1")
+            Xdo($"click --window {BuscarVentana("Cancel")} 1")
         Else
-            Xdo($"mousemove --window {Dialogo} 300 100 type --delay 20 {Ruta}")
-            Xdo("key Return")
+            Xdo($"type --window {Dialogo} --delay 20 {Ruta}")
+            Xdo($"key --window {Dialogo} Return")
         End If
         Esperar()
     End Sub
