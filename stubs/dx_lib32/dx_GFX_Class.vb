@@ -31,7 +31,6 @@ Public Class dx_GFX_Class
         pGraphics = Graphics.FromImage(pBuffer)
         ' Images are stretched without filtering (Blit_Filter.Filter_None).
         pGraphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
-        pGraphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.Half
     End Sub
 
     ''' <summary>
@@ -86,7 +85,6 @@ Public Class dx_GFX_Class
         If Region.Width <= 0 OrElse Region.Height <= 0 Then Region = New Rectangle(Point.Empty, Imagen.Size)
         Using Atributos As New ImageAttributes
             Atributos.SetColorMatrix(New ColorMatrix With {.Matrix33 = ((Color >> 24) And &HFF) / 255.0F})
-            Atributos.SetWrapMode(Drawing2D.WrapMode.TileFlipXY)
             pGraphics.DrawImage(Imagen, New Rectangle(X, Y, Width, Height), Region.X, Region.Y, Region.Width, Region.Height, GraphicsUnit.Pixel, Atributos)
         End Using
     End Sub
