@@ -1,9 +1,3 @@
-Imports System.Diagnostics
-Imports System.Drawing
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' The game, started as its user starts it (My.Application's Main, on a thread of its own) in the
 ''' X display that the tests run in. Mouse and keys reach its window through that display with

@@ -1,8 +1,5 @@
 ' Stand-in for the DirectX library dx_lib32 (see Tipos.vb): graphics, drawn with System.Drawing
 ' into a back buffer that Frame shows in the program's window.
-Imports System.Drawing
-Imports System.Drawing.Imaging
-Imports System.Windows.Forms
 
 Public Class dx_GFX_Class
 

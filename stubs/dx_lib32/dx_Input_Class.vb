@@ -1,7 +1,5 @@
 ' Stand-in for the DirectX library dx_lib32 (see Tipos.vb): mouse and keyboard, read from the
 ' window's own events.
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Public Class dx_Input_Class
 

@@ -1,5 +1,4 @@
 ' Stand-in for the DirectX library dx_lib32 (see Tipos.vb): helpers.
-Imports System.Windows.Forms
 
 Public Class dx_System_Class
 
