@@ -49,10 +49,7 @@ Public Class dx_GFX_Class
     End Function
 
     Public Sub MAP_Unload(ByVal Map As Integer)
-        If Mapa(Map) IsNot Nothing Then
-            pMaps(Map).Dispose()
-            pMaps(Map) = Nothing
-        End If
+        Liberar(pMaps, Map)
     End Sub
 
     Public Sub MAP_GetInfo(ByVal Map As Integer, ByRef Info As GFX_Info)
@@ -109,10 +106,7 @@ Public Class dx_GFX_Class
     End Function
 
     Public Sub FONT_UnloadSystemFont(ByVal Font As Integer)
-        If Font >= 0 AndAlso Font < pFonts.Count AndAlso pFonts(Font) IsNot Nothing Then
-            pFonts(Font).Dispose()
-            pFonts(Font) = Nothing
-        End If
+        Liberar(pFonts, Font)
     End Sub
 
     ''' <summary>
@@ -126,6 +120,16 @@ Public Class dx_GFX_Class
         Application.DoEvents()
         Frames += 1
         pGraphics.Clear(Drawing.Color.Black)
+    End Sub
+
+    ''' <summary>
+    ''' Frees a map or a font; a handle that is not loaded, or is already free, is left alone.
+    ''' </summary>
+    Private Shared Sub Liberar(Of T As IDisposable)(ByVal Lista As List(Of T), ByVal Handle As Integer)
+        If Handle >= 0 AndAlso Handle < Lista.Count AndAlso Lista(Handle) IsNot Nothing Then
+            Lista(Handle).Dispose()
+            Lista(Handle) = Nothing
+        End If
     End Sub
 
     Private Function Mapa(ByVal Map As Integer) As Bitmap
