@@ -237,7 +237,15 @@ Public Class ClsVentana
                 pGFX.DRAW_MapEx(pImg, ptrLoc.X, ptrLoc.Y, nZ, ptrLoc.Width, ptrLoc.Height, 0, Blit_Alpha.Blendop_Color, pGFX.ARGB_Set(pAlphaVisu, 255, 255, 255), Blit_Mirror.Mirror_None, Blit_Filter.Filter_None, False)
 
                 If pTexto <> "" Then
-                    pGFX.DRAW_Text(pFont, pTexto, 100, 100, nZ, pFontColor, Text_Align.Align_Center)
+                    ' The caption is placed in the frame: AlinHor anchors it at the left edge, the
+                    ' centre or the right edge, and AlinVer starts it at the top, middle or bottom.
+                    Dim TextoX As Integer = ptrLoc.X + ptrLoc.Width \ 2
+                    Dim TextoY As Integer = ptrLoc.Y + ptrLoc.Height \ 2
+                    If AlinHor = Text_Align.Align_Left Then TextoX = ptrLoc.X
+                    If AlinHor = Text_Align.Align_Right Then TextoX = ptrLoc.X + ptrLoc.Width
+                    If AlinVer = EnumAlinVer.Superior Then TextoY = ptrLoc.Y
+                    If AlinVer = EnumAlinVer.Inferior Then TextoY = ptrLoc.Y + ptrLoc.Height
+                    pGFX.DRAW_Text(pFont, pTexto, TextoX, TextoY, nZ, pFontColor, AlinHor)
                 End If
             End If
         End If
@@ -250,7 +258,7 @@ Public Class ClsVentana
         '[Evento = Mouse_clic] - clic del Mouse
         If pSystem.MATH_PointInRect(mouse.X, mouse.Y, pLoc) And pVisible = True Then
             pMouseSobre = True
-            pFoco = True
+            Foco = True
 
             'Comprobamos los eventos del mouse
             If mouseOld.Left_Button = False And mouse.Left_Button Then
@@ -258,7 +266,7 @@ Public Class ClsVentana
             End If
         Else
             pMouseSobre = False
-            pFoco = False
+            Foco = False
         End If
 
 

@@ -335,6 +335,8 @@ Public Class Form1
         Dim direc As String
         direc = oSystem.DLG_OpenFile(0, "Todos los archivos de imagen|*.bmp;*.gif;*.jpg;*.png", "Abrir imagen", My.Computer.FileSystem.SpecialDirectories.MyPictures)
         If direc <> "" Then
+            ' The picture chosen before is freed; the code after the loop frees the last one.
+            If ImagenCargada Then Call oGFX.MAP_Unload(imgImagen)
             imgImagen = oGFX.MAP_LOAD(direc, 0)
             ' The chosen picture becomes oPCT1's image, which Calcular_cuadros and Draw_Cuadros
             ' read tile regions from.

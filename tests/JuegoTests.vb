@@ -28,6 +28,14 @@ Public Class JuegoTests
                       End Function)
     End Sub
 
+    ''' <summary>
+    ''' The alpha that a panel of the game draws with.
+    ''' </summary>
+    Private Shared Function AlfaVisible(ByVal Juego As Juego, ByVal Nombre As String) As Integer
+        Dim Panel As Global.ClsVentana.ClsVentana = Juego.Panel(Nombre)
+        Return Juego.EnJuego(Function() GetType(Global.ClsVentana.ClsVentana).GetField("pAlphaVisu", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Panel))
+    End Function
+
     <Fact>
     Public Sub Start_ShowsMenuWindow_AndEscapeEndsProgram()
         Using Juego As New Juego
@@ -55,11 +63,19 @@ Public Class JuegoTests
     <Fact>
     Public Sub ChoosePicture_CancelKeepsAll_ChosenFileBecomesPreviewAndOpensPlay()
         Using Juego As New Juego
+            ' A focus reduction on the picture button: it draws fainter while the pointer is on it.
+            Dim Boton As Global.ClsVentana.ClsVentana = Juego.Panel("oBtnLoadImg")
+            Juego.EnJuego(Function()
+                              Boton.ModTransparencia = 20
+                              Return True
+                          End Function)
             Juego.ElegirImagen("")
             Assert.False(Juego.Campo("ImagenCargada"))
             Assert.Equal(80, Juego.Panel("oBtnJuego1").Transparencia)
+            Assert.Equal(204, AlfaVisible(Juego, "oBtnLoadImg"))
 
             Juego.NuevaPartida()
+            Assert.Equal(255, AlfaVisible(Juego, "oBtnLoadImg"))
             Assert.True(Juego.Campo("ImagenCargada"))
             Assert.Equal(Juego.Campo("imgImagen"), Juego.Panel("oPCT1").Imagen)
             Assert.NotEqual(-1L, Juego.Panel("oPCT1").Imagen)

@@ -22,6 +22,8 @@ End Structure
 
 Public Enum Text_Align
     Align_Center
+    Align_Left
+    Align_Right
 End Enum
 
 Public Enum Blit_Alpha

@@ -90,7 +90,7 @@ Public Class dx_GFX_Class
     End Sub
 
     Public Sub DRAW_Text(ByVal Font As Integer, ByVal Text As String, ByVal X As Integer, ByVal Y As Integer, ByVal Z As Integer, ByVal Color As Integer, ByVal Align As Text_Align)
-        Using Pincel As New SolidBrush(Drawing.Color.FromArgb(Color)), Formato As New StringFormat With {.Alignment = StringAlignment.Center}
+        Using Pincel As New SolidBrush(Drawing.Color.FromArgb(Color)), Formato As New StringFormat With {.Alignment = {StringAlignment.Center, StringAlignment.Near, StringAlignment.Far}(Align)}
             pGraphics.DrawString(Text, pFonts(Font), Pincel, X, Y, Formato)
         End Using
     End Sub
