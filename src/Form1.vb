@@ -109,7 +109,7 @@ Public Class Form1
         MainLoop = True
 
         'Cargando Controles
-        oEscena.load(oGFX, oSystem, imgfondo1, 1024, 768, 0, 0)
+        oEscena.load(oGFX, oSystem, imgFondo1, 1024, 768, 0, 0)
         ' Both screens use the same background and rectangle; only the visibility flags set in the
         ' click handlers tell them apart.
         oMenu1.load(oGFX, oSystem, imgMenu1, 920, 700, 10, 10)
@@ -337,7 +337,7 @@ Public Class Form1
         If direc <> "" Then
             ' The picture chosen before is freed; the code after the loop frees the last one.
             If ImagenCargada Then Call oGFX.MAP_Unload(imgImagen)
-            imgImagen = oGFX.MAP_LOAD(direc, 0)
+            imgImagen = oGFX.MAP_Load(direc, 0)
             ' The chosen picture becomes oPCT1's image, which Calcular_cuadros and Draw_Cuadros
             ' read tile regions from.
             oPCT1.Imagen = imgImagen
@@ -372,7 +372,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub opct2_EventHandler() Handles oPCT2.Mouse_clic
+    Private Sub oPCT2_EventHandler() Handles oPCT2.Mouse_clic
         ' Al hacer Clic en el Picture del Juego
         Dim temp As Integer
         ' Converts the mouse position into a board cell. For example, mouse (375, 250) with the
