@@ -267,20 +267,20 @@ Public Class Form1
         ' Identifica cada cuadro de la imagen 
         '-------------------------------------------
         Dim info As New GFX_Info
-        Dim bajo As Integer
+        Dim alto As Integer
         Dim ancho As Integer
         Dim f As Integer
         Dim c As Integer
         Call oGFX.MAP_GetInfo(oPCT1.Imagen, info)
 
         ancho = info.Width / 8
-        bajo = info.Height / 6
+        alto = info.Height / 6
         For f = 0 To 5
             For c = 0 To 7
                 cuadros(c + f * 8).X = c * ancho
                 cuadros(c + f * 8).Width = ancho
-                cuadros(c + f * 8).Y = f * bajo
-                cuadros(c + f * 8).Height = bajo
+                cuadros(c + f * 8).Y = f * alto
+                cuadros(c + f * 8).Height = alto
             Next c
         Next f
 
